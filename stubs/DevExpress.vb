@@ -277,11 +277,12 @@ Namespace DevExpress.XtraGrid
             AutoGenerateColumns = False
             AllowUserToAddRows = False
             RowHeadersVisible = False
+            AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill
             Me.ReadOnly = True
         End Sub
 
-        ' The table's rows through the main view's visible columns, in VisibleIndex order and in the
-        ' view's sort order. The view of the table follows it as rows are added.
+        ' The table's rows through the main view's visible columns, in VisibleIndex order, their widths
+        ' shared out as the columns' Width say, and in the view's sort order. The view of the table follows it as rows are added.
         Public Shadows Property DataSource As Object
             Get
                 Return Tabela
@@ -291,7 +292,7 @@ Namespace DevExpress.XtraGrid
                 Dim Vista As GridView = MainView
                 Columns.Clear()
                 For Each Coluna As GridColumn In Vista.Columns.Where(Function(C) C.Visible).OrderBy(Function(C) C.VisibleIndex)
-                    Dim Celulas As New DataGridViewTextBoxColumn With {.HeaderText = Coluna.Caption, .DataPropertyName = Coluna.FieldName, .Width = Coluna.Width}
+                    Dim Celulas As New DataGridViewTextBoxColumn With {.HeaderText = Coluna.Caption, .DataPropertyName = Coluna.FieldName, .FillWeight = Coluna.Width}
                     If Coluna.DisplayFormat.FormatType = FormatType.DateTime Then Celulas.DefaultCellStyle.Format = Coluna.DisplayFormat.FormatString
                     Columns.Add(Celulas)
                 Next
