@@ -62,7 +62,7 @@ Public Class BackupTestes
         Janela.FazerBackup()
         Assert.Equal(11, Log(Janela).Rows.Count)
         Assert.Equal(Enumerable.Range(23, 11).Select(Function(N) CDec(N)).ToArray(), Log(Janela).Rows.Cast(Of DataRow).Select(Function(Linha) CDec(Linha("Contador"))).ToArray())
-        Assert.Equal(Linhas("Servidor Dados", "Movimentação"), Linhas("Servidor Backup", "Movimentação"))
+        Assert.Equal(Linhas("Servidor Dados", "Composições"), Linhas("Servidor Backup", "Composições"))
     End Sub
 
     <Fact>
