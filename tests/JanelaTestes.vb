@@ -8,13 +8,14 @@ Public Class JanelaTestes
     Public Sub LogTemSuasColunasEContadorSegueAposNovoLog()
         Dim Janela As New Frm_Backup_Dinamico
         Janela.PreparaDataset()
-        Dim Horario As New Date(2026, 12, 15, 10, 20, 30)
+        Dim Horario As New Date(2026, 12, 15, 15, 20, 30)
         Janela.AdicionaValorColuna(Horario, "Cópia Estoque OK")
 
         Dim Tabela As DataTable = Log(Janela)
         Assert.Equal({"Contador", "Horario", "Ocorrencia"}, Tabela.Columns.Cast(Of DataColumn).Select(Function(C) C.ColumnName))
         Assert.Equal({GetType(Decimal), GetType(Date), GetType(String)}, Tabela.Columns.Cast(Of DataColumn).Select(Function(C) C.DataType))
         Assert.Equal({1D, Horario, "Cópia Estoque OK"}, Tabela.Rows(0).ItemArray)
+        Assert.Equal("15:20:30", Janela.GridControl1.Rows(0).Cells(1).FormattedValue)
 
         Janela.PreparaDataset()
         Janela.AdicionaValorColuna(Horario, "Cópia Clientes OK")
