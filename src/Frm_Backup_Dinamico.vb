@@ -395,11 +395,13 @@ Public Class Frm_Backup_Dinamico
     Public Sub Finaliza()
 
         Dim Resposta As String
+        Dim TimerLigado As Boolean = Timer1.Enabled
         Resposta = MsgBox("Deseja encerrar o backup ?", MsgBoxStyle.YesNo + MsgBoxStyle.Question + MsgBoxStyle.DefaultButton2, "Backup Dinâmico")
 
         If Resposta = vbNo Then
-            ' Answering No re-enables the timer and goes on waiting for the next backup.
-            Timer1.Enabled = True
+            ' Answering No leaves the timer as it was. A backup in progress turned it off and turns it
+            ' back on when it ends, so no second backup starts inside it.
+            Timer1.Enabled = TimerLigado
             Exit Sub
         End If
 

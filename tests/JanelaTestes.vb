@@ -39,7 +39,6 @@ Public Class JanelaTestes
     Public Sub FecharRespondidoNaoSegueEsperando()
         Using Janela As New Frm_Backup_Dinamico
             Janela.Show()
-            Janela.Timer1.Enabled = False
             Dim Textos = Responde(DialogResult.No, Sub() Janela.BotaoFechar.PerformClick())
             Assert.Equal({"Deseja encerrar o backup ?"}, Textos)
             Assert.True(Janela.Timer1.Enabled)
