@@ -86,21 +86,21 @@ Public Class Frm_Backup_Dinamico
 
             Dim Retorno As Boolean = False
 
-            Dim CustomersColumn As DataColumn = New DataColumn()
+            Dim NovaColuna As DataColumn = New DataColumn()
 
-            CustomersColumn.ColumnName = Coluna
+            NovaColuna.ColumnName = Coluna
 
             ' Any other Tipo leaves the DataColumn default type, String.
             Select Case Tipo
                 Case 1
-                    CustomersColumn.DataType = System.Type.GetType("System.Decimal")
+                    NovaColuna.DataType = System.Type.GetType("System.Decimal")
                 Case 2
-                    CustomersColumn.DataType = System.Type.GetType("System.String")
+                    NovaColuna.DataType = System.Type.GetType("System.String")
                 Case 3
-                    CustomersColumn.DataType = System.Type.GetType("System.DateTime")
+                    NovaColuna.DataType = System.Type.GetType("System.DateTime")
             End Select
 
-            Datatable1.Columns.Add(CustomersColumn)
+            Datatable1.Columns.Add(NovaColuna)
 
             Retorno = True
 
