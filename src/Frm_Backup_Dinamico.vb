@@ -33,8 +33,6 @@ Public Class Frm_Backup_Dinamico
 
         End Try
 
-        Dim Retorno As Boolean = False
-
         DataSET_Backup = New DataSet
         DataTABLE_Backup = New DataTable
 
@@ -52,9 +50,7 @@ Public Class Frm_Backup_Dinamico
         ' DataSet is disposed.
         GridControl1.DataSource = DataSET_Backup.Tables(0)
 
-        Retorno = True
-
-        Return Retorno
+        Return True
 
     End Function
 
@@ -84,8 +80,6 @@ Public Class Frm_Backup_Dinamico
 
         Try
 
-            Dim Retorno As Boolean = False
-
             Dim NovaColuna As DataColumn = New DataColumn()
 
             NovaColuna.ColumnName = Coluna
@@ -102,9 +96,7 @@ Public Class Frm_Backup_Dinamico
 
             Datatable1.Columns.Add(NovaColuna)
 
-            Retorno = True
-
-            Return Retorno
+            Return True
 
         Catch ex As Exception
 
