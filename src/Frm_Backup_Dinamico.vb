@@ -163,8 +163,8 @@ Public Class Frm_Backup_Dinamico
 
         progressBarControl3.Visible = True
 
-        Dim Maximo As Object = 10
-        Dim Conta As Object = 1
+        Dim Maximo As Integer = 10
+        Dim Conta As Integer = 1
 
         ' Each run adds 11 rows, one per table. The log therefore holds 11 rows after the first
         ' run and 22 after the second, and the third run clears it back to 11. ContadorBackups is
