@@ -386,7 +386,7 @@ Public Class Frm_Backup_Dinamico
 
     Public Sub Finaliza()
 
-        Dim Resposta As String
+        Dim Resposta As MsgBoxResult
         Dim TimerLigado As Boolean = Timer1.Enabled
         Resposta = MsgBox("Deseja encerrar o backup ?", MsgBoxStyle.YesNo + MsgBoxStyle.Question + MsgBoxStyle.DefaultButton2, "Backup Dinâmico")
 
